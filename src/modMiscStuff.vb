@@ -6,7 +6,7 @@ Imports System.IO
 Imports Microsoft.VisualBasic.FileIO
 Imports System.Reflection
 
-Module modMiscStuff
+Public Module modMiscStuff
   Public Function GetArcGISVersion() As String
     Dim pRK As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\ESRI\ArcGIS")
     Dim p As String = CStr(pRK.GetValue("RealVersion", ""))
