@@ -4,11 +4,12 @@ Module Example
   Sub Main(ByVal args() As String)
     Dim sFile As String = args(0)
     Console.WriteLine("ArcGIS version: " & GetArcGISVersion())
-    Console.WriteLine("Folder: " & Get_DirName(sFile))
+    Dim sDir As String = Get_DirName(sFile)
+    Console.WriteLine("Folder: " & sDir)
     Console.WriteLine("Name: " & Get_Name(sFile))
     Console.WriteLine("Extension: " & Get_Extension(sFile))
 
-    Dim sCopy As String = GetTempFile(Get_DirName(sFile), "tmp")
+    Dim sCopy As String = GetTempFile(sDir, "tmp")
     Copy_File(sFile, sCopy)
     Try
       Dim sLines() As String = File.ReadAllLines(sCopy)
