@@ -316,15 +316,15 @@ Public Module modMiscStuff
 
   Public Function RandomString(ByVal iNum As Integer) As String
     Dim AllowableChars() As Char = "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz0123456789_".ToCharArray
-    Dim Rand As New Random
+    Static Rand As New Random
     Dim s As String = ""
     For i As Integer = 1 To iNum
       If 1 = i Then
         ' The first character always comes from the uppercase letters, so the name never starts
         ' with a digit or underscore.
-        s = s & AllowableChars(Rand.Next(0, 25))
+        s = s & AllowableChars(Rand.Next(0, 26))
       Else
-        s = s & AllowableChars(Rand.Next(0, AllowableChars.Length - 1))
+        s = s & AllowableChars(Rand.Next(0, AllowableChars.Length))
       End If
     Next
     Return s
@@ -333,8 +333,8 @@ Public Module modMiscStuff
   Public Function OccurancesOfString(ByVal sSource As String, ByVal sSearchString As String) As Integer
     Dim iOccurances As Integer
     iOccurances = 0
-    ' Counts non-overlapping matches, e.g. "aa" occurs once in "aaa".
-    If sSource.Contains(sSearchString) Then
+    ' Counts non-overlapping matches, e.g. "aa" occurs once in "aaa"; an empty search text gives 0.
+    If sSource.Contains(sSearchString) AndAlso sSearchString <> "" Then
       Dim psource As String = sSource
       Do While psource.Contains(sSearchString)
         iOccurances += 1
