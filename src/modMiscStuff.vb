@@ -19,10 +19,8 @@ Public Module modMiscStuff
     Dim TheTime As DateTime
     Dim EndTime As DateTime
     TheTime = Now
-    TheTime.AddSeconds(0.0000115740740740741#)
-    TheTime = Now
     TheTime = TheTime.AddSeconds(0.0000115740740740741#)
-    EndTime = TheTime.AddSeconds(CType(dblSecs, Double))
+    EndTime = TheTime.AddSeconds(dblSecs)
     ' Keeps pumping window messages until the end time passes, so the interface stays responsive
     ' during the wait; a zero or negative delay returns almost at once.
     Do While Now <= EndTime
