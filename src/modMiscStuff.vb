@@ -47,9 +47,7 @@ Public Module modMiscStuff
   End Function
 
   Public Function Change_Extension(ByVal sFile As String, ByVal sExt As String) As String
-    Dim sNewName As String
-    sNewName = System.IO.Path.ChangeExtension(sFile, sExt)
-    Return sNewName
+    Return System.IO.Path.ChangeExtension(sFile, sExt)
   End Function
 
   Public Function Get_DirName(ByVal sFile As String) As String
@@ -195,12 +193,10 @@ Public Module modMiscStuff
 
     Dim sStr As String
     Dim sTemp As String
-    Dim sRem As String
     Dim lLoc As Integer
     sTemp = sString
-    sRem = sSep
 
-    lLoc = InStr(sTemp, sRem)
+    lLoc = InStr(sTemp, sSep)
     If lLoc = 0 Then 'No Separator
       sStr = sTemp
       sTemp = ""
@@ -222,13 +218,11 @@ Public Module modMiscStuff
 
     Dim sStr As String
     Dim sTemp As String
-    Dim sRem As String
     Dim lLoc As Integer
     Dim sstr2 As String
     sTemp = sString
-    sRem = sSep
 
-    lLoc = InStr(sTemp, sRem)
+    lLoc = InStr(sTemp, sSep)
     If lLoc <= 0 Then 'No Separator
       sStr = sTemp
       sTemp = ""
