@@ -9,10 +9,10 @@ Imports System.Reflection
 Public Module modMiscStuff
   Public Function GetArcGISVersion() As String
     Dim pRK As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\ESRI\ArcGIS")
-    Dim p As String = CStr(pRK.GetValue("RealVersion", ""))
+    Dim sVersion As String = CStr(pRK.GetValue("RealVersion", ""))
     ' Drops the last dotted part of RealVersion, so "10.8.1" becomes "10.8".
-    p = p.Substring(0, p.LastIndexOf("."))
-    Return p
+    sVersion = sVersion.Substring(0, sVersion.LastIndexOf("."))
+    Return sVersion
   End Function
 
   Public Sub Delay(ByVal dblSecs As Double)
@@ -219,7 +219,7 @@ Public Module modMiscStuff
     Dim sStr As String
     Dim sTemp As String
     Dim lLoc As Integer
-    Dim sstr2 As String
+    Dim sRest As String
     sTemp = sString
 
     lLoc = InStr(sTemp, sSep)
@@ -240,12 +240,12 @@ Public Module modMiscStuff
         'I got the comma inside the parentheses in csvs. Fun, fun...
         lLoc = InStr(sTemp, sDel)
         If (lLoc > 0) Then
-          sstr2 = Mid(sTemp, 1, lLoc)
+          sRest = Mid(sTemp, 1, lLoc)
           sTemp = Mid(sTemp, lLoc + 1, sTemp.Length - lLoc)
           ' Skips the separator that follows the closing qualifier so the next call starts on the
           ' next field.
           If (sTemp.Length > 0 And Mid(sTemp, 1, 1) = sSep) Then sTemp = Mid(sTemp, 2)
-          sStr = sStr & "," & sstr2
+          sStr = sStr & "," & sRest
         End If
       End If
     End If
